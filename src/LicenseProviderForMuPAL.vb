@@ -19,6 +19,31 @@ Partial Friend Class LicenseProviderForMuPAL
     Public Sub New()
     End Sub
 
+    ''' <summary>
+    ''' Grants a license when the licence file beside the library holds a key in the section
+    ''' named after the licensed type, and refuses otherwise. The refusal is shown in a
+    ''' message box at design time only.
+    ''' </summary>
+    Public Overrides Function GetLicense(ByVal context As LicenseContext, ByVal type As Type, ByVal instance As Object, ByVal allowExceptions As Boolean) As License
+        Dim key As String = Nothing
+        Try
+            Dim licenseFilePath As String = combiner(Path.GetDirectoryName(type.Assembly.Location), type.Name & ".lic")
+            key = New LicenseFile.LicenseFileReader(licenseFilePath).GetValue(type.Name, "Key")
+        Catch ex As Exception
+        End Try
+        If Not String.IsNullOrEmpty(key) Then
+            Return New ProviderLicense(Me, key)
+        End If
+        If Not allowExceptions Then
+            Return Nothing
+        End If
+        Dim refusal As New LicenseException(type, instance, "No valid license for " & type.FullName & " was found.")
+        If context.UsageMode = LicenseUsageMode.Designtime Then
+            Call New MessageDialog(refusal.Message).Show()
+        End If
+        Throw refusal
+    End Function
+
     Friend NotInheritable Class Containers
 
         Public Sub New()
@@ -52,6 +77,13 @@ Partial Friend Class LicenseProviderForMuPAL
                 ''' Joins two strings into one.
                 ''' </summary>
                 Public Delegate Function StringCombiner(ByVal first As String, ByVal second As String) As String
+
+                ''' <summary>
+                ''' Points the provider's combiner at Path.Combine.
+                ''' </summary>
+                Friend Shared Sub Initialize()
+                    combiner = AddressOf Path.Combine
+                End Sub
 
             End Class
 
@@ -163,6 +195,23 @@ Partial Friend Class LicenseProviderForMuPAL
                 ' leaves through the Return at end of input.
                 Throw New Exception()
             End Sub
+
+            ''' <summary>
+            ''' Returns the value of the key line named keyName in the section named
+            ''' sectionName, or Nothing when there is none.
+            ''' </summary>
+            Public Function GetValue(ByVal sectionName As String, ByVal keyName As String) As String
+                For Each block As LicenseBlock In sectionBlocks
+                    If block.GetName() = sectionName Then
+                        For Each keyLine As LicenseLine In block.GetLines()
+                            If keyLine.GetKey() = keyName Then
+                                Return keyLine.GetValue()
+                            End If
+                        Next
+                    End If
+                Next
+                Return Nothing
+            End Function
         End Class
 
         Partial Friend NotInheritable Class LicenseLine
@@ -191,6 +240,44 @@ Partial Friend Class LicenseProviderForMuPAL
                 Me.SetKey(key)
                 Me.SetValue(value)
             End Sub
+
+            ''' <summary>
+            ''' Splits a key line at its first "=" into key and value.
+            ''' </summary>
+            Public Sub Parse(ByVal line As String)
+                Dim separator As Integer = line.IndexOf("="c)
+                If separator < 0 Then
+                    Throw New FormatException("No '=' in license line: " & line)
+                End If
+                Me.SetKey(line.Substring(0, separator).Trim())
+                Me.SetValue(line.Substring(separator + 1).Trim())
+            End Sub
+
+            Public Sub SetComments(ByVal comments As String())
+                commentLines = comments
+            End Sub
+
+            Public Sub SetKey(ByVal key As String)
+                If Not keyRegex.IsMatch(key) Then
+                    Throw New FormatException("Invalid license key name: " & key)
+                End If
+                keyText = key
+            End Sub
+
+            Public Sub SetValue(ByVal value As String)
+                If Not valueRegex.IsMatch(value) Then
+                    Throw New FormatException("Invalid license value: " & value)
+                End If
+                valueText = value
+            End Sub
+
+            Public Function GetKey() As String
+                Return keyText
+            End Function
+
+            Public Function GetValue() As String
+                Return valueText
+            End Function
         End Class
 
         Partial Friend NotInheritable Class LicenseBlock
@@ -210,6 +297,25 @@ Partial Friend Class LicenseProviderForMuPAL
                 Me.SetName(name)
                 Me.SetComments(comments)
             End Sub
+
+            Public Sub SetName(ByVal name As String)
+                If Not headerRegex.IsMatch(name) Then
+                    Throw New FormatException("Invalid license section name: " & name)
+                End If
+                blockName = name
+            End Sub
+
+            Public Sub SetComments(ByVal comments As String())
+                commentLines = comments
+            End Sub
+
+            Public Function GetName() As String
+                Return blockName
+            End Function
+
+            Public Function GetLines() As ArrayList
+                Return lines
+            End Function
         End Class
 
     End Class
@@ -225,6 +331,17 @@ Partial Friend Class LicenseProviderForMuPAL
         Public Sub New(ByVal provider As LicenseProviderForMuPAL, ByVal key As String)
             Me.Initialize(provider, key)
         End Sub
+
+        Private Sub Initialize(ByVal provider As LicenseProviderForMuPAL, ByVal key As String)
+            owner = provider
+            keyValue = key
+        End Sub
+
+        Public Overrides ReadOnly Property LicenseKey As String
+            Get
+                Return keyValue
+            End Get
+        End Property
 
         ''' <summary>
         ''' Holds nothing to release.

@@ -31,4 +31,14 @@ Partial Friend NotInheritable Class MessageDialog
     Private Sub GOLIATH()
     End Sub
 
+    ''' <summary>
+    ''' Shows the message owned by the foreground window, or by the desktop when no window
+    ''' has focus.
+    ''' </summary>
+    Public Function Show() As DialogResult
+        Dim ownerHandle As IntPtr = WindowHandleWrapper.GetForegroundWindow()
+        If ownerHandle = IntPtr.Zero Then ownerHandle = WindowHandleWrapper.GetDesktopWindow()
+        Return MessageBox.Show(New WindowHandleWrapper(ownerHandle), messageText, captionText, buttons, icon, defaultButton)
+    End Function
+
 End Class

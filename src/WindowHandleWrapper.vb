@@ -24,4 +24,10 @@ Partial Friend Class WindowHandleWrapper
         handleValue = windowHandle
     End Sub
 
+    Public ReadOnly Property Handle As IntPtr Implements IWin32Window.Handle
+        Get
+            Return handleValue
+        End Get
+    End Property
+
 End Class
