@@ -58,7 +58,7 @@ Partial Public NotInheritable Class MuPAL
     ''' The base is passed on as its integer value: Dec 0, Hex 1, Bin 2.
     ''' </summary>
     Public Sub New(ByVal s As String, ByVal base As Base)
-        Me.SetValue(s, CInt(base))
+        Me.SetValue(s, base)
     End Sub
 
 #End Region
